@@ -26,6 +26,7 @@ Friend Enum ElementType
 	ShuffleButton = 19
 
 	PanelMinusProgressBar = 20
+	PlayerPanel = 21
 End Enum
 
 Friend Enum ElementAnchor
@@ -36,4 +37,27 @@ Friend Enum ElementAnchor
 	Bottom = 3
 	HorizontalCenter = 4
 	VerticalCenter = 5
+End Enum
+
+''' <summary>
+''' The record kind byte of a compiled skin. 0 ends the stream and 2 stands for the source skin's
+''' root, so neither is used here.
+''' </summary>
+Friend Enum ElementReplacementStrategy
+	SpecialElement = 1
+	PlayerPanel = 3
+End Enum
+
+''' <summary>
+''' The part tag byte of a special element record. None closes the part list.
+''' </summary>
+Friend Enum ElementPartType
+	None = 0
+	bitmap = 1
+	backgroundcolor = 2
+	backgroundcolor2 = 3
+	foregroundcolor = 4
+	foregroundcolor2 = 5
+	bordercolor = 6
+	settings = 7
 End Enum

@@ -97,11 +97,11 @@ Public Class Form1
     ''' Setting Checked in code does not raise Click.
     ''' </summary>
     Private Sub prevEnabled_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles prevEnabled.Click
-        Me.playerPanel.SetState(ElementType.PrevTrackButton, If(Me.prevEnabled.Checked, ElementState.Normal, ElementState.Disabled))
+        Me.playerPanel.SetState(ElementType.PrevTrackButton, If(Me.prevEnabled.Checked, ElementState.Default, ElementState.Disabled))
     End Sub
 
     Private Sub nextEnabled_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nextEnabled.Click
-        Me.playerPanel.SetState(ElementType.NextTrackButton, If(Me.nextEnabled.Checked, ElementState.Normal, ElementState.Disabled))
+        Me.playerPanel.SetState(ElementType.NextTrackButton, If(Me.nextEnabled.Checked, ElementState.Default, ElementState.Disabled))
     End Sub
 
     Private Sub spectrumOn_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles spectrumOn.Click

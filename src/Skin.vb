@@ -238,6 +238,103 @@ Friend Class Skin
     End Sub
 
     ''' <summary>
+    ''' Reads the player panel layout in skinUrl. Its top element names the source skin in its
+    ''' source attribute, a file name relative to the program folder, which is loaded first for
+    ''' the theme colours. Each element becomes one Element in file order, and image paths are
+    ''' relative to the program folder.
+    ''' </summary>
+    Public Shared Sub LoadPlayerSkin(skinUrl As String)
+        Dim elements As New List(Of Element)
+
+        Using fs = New FileStream(skinUrl, FileMode.Open, FileAccess.Read, FileShare.Read, 4096, FileOptions.SequentialScan)
+            Using reader As New XmlTextReader(fs)
+                reader.XmlResolver = Nothing
+                reader.MoveToContent()
+                LoadXmlSkin(reader.GetAttribute("source"))
+                While (reader.Read)
+                    If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "element" Then
+                        elements.Add(ReadElement(reader))
+                    ElseIf reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "replacementElement" Then
+                        Dim rule As ElementLocationRule = ParseLocation(reader.GetAttribute("replaceWith"), reader.GetAttribute("offsetAdjustment"))
+                        Select Case GetElementType(reader.GetAttribute("id"))
+                            Case ElementType.Spectrum
+                                SpectrumReplacement = rule
+
+                            Case ElementType.TrackRating
+                                TrackRatingReplacement = rule
+
+                            Case ElementType.TrackLove
+                                TrackLoveReplacement = rule
+                        End Select
+                    End If
+                End While
+            End Using
+        End Using
+
+        ControlElements = elements.ToArray()
+    End Sub
+
+    ''' <summary>
+    ''' A side that is not given is relative to None. The stretch points and drawPlayButton come
+    ''' from the first images entry only, and an element without images gets one empty set.
+    ''' </summary>
+    Private Shared Function ReadElement(reader As XmlTextReader) As Element
+        Dim sides() As String = {"left", "top", "right", "bottom"}
+        Dim rules(3) As ElementLocationRule
+        Dim images As New List(Of Bitmap())
+        Dim stretch(3) As Integer
+        Dim drawPlayButton As Boolean = False
+
+        For i = 0 To 3
+            rules(i).RelativeTo = ElementType.None
+        Next
+
+        Dim id As ElementType = GetElementType(reader.GetAttribute("id"))
+        Dim parent As ElementType = GetElementType(reader.GetAttribute("parent"))
+
+        Using subtree As XmlReader = reader.ReadSubtree()
+            While subtree.Read()
+                If subtree.NodeType <> XmlNodeType.Element Then Continue While
+
+                Select Case subtree.Name
+                    Case "left", "top", "right", "bottom"
+                        rules(Array.IndexOf(sides, subtree.Name)) = ParseLocation(subtree.GetAttribute("relativeTo"), subtree.GetAttribute("offset"))
+
+                    Case "bufferingMargin"
+                        Dim margin As New Padding
+                        Integer.TryParse(subtree.GetAttribute("left"), margin.Left)
+                        Integer.TryParse(subtree.GetAttribute("top"), margin.Top)
+                        Integer.TryParse(subtree.GetAttribute("right"), margin.Right)
+                        Integer.TryParse(subtree.GetAttribute("bottom"), margin.Bottom)
+                        BufferingMargin = margin
+
+                    Case "images"
+                        If images.Count = 0 Then
+                            Integer.TryParse(subtree.GetAttribute("stretchY1"), stretch(0))
+                            Integer.TryParse(subtree.GetAttribute("stretchY2"), stretch(1))
+                            Integer.TryParse(subtree.GetAttribute("stretchX1"), stretch(2))
+                            Integer.TryParse(subtree.GetAttribute("stretchX2"), stretch(3))
+                            Boolean.TryParse(subtree.GetAttribute("drawPlayButton"), drawPlayButton)
+                        End If
+                        images.Add({ReadImage(subtree, "default"), ReadImage(subtree, "highlight"), ReadImage(subtree, "disabled")})
+                End Select
+            End While
+        End Using
+
+        If images.Count = 0 Then
+            images.Add(New Bitmap(2) {})
+        End If
+
+        Return New Element(id, rules, images.ToArray(), parent, drawPlayButton, stretch(0), stretch(1), stretch(2), stretch(3))
+    End Function
+
+    Private Shared Function ReadImage(reader As XmlReader, name As String) As Bitmap
+        Dim url As String = reader.GetAttribute(name)
+        If String.IsNullOrEmpty(url) Then Return Nothing
+        Return PictureManager.GetBitmap(Path.Combine(Application.StartupPath, url))
+    End Function
+
+    ''' <summary>
     ''' Colour entries are applied by id as they are read, and unknown ids are ignored. A variable
     ''' only works in entries that come after its variables element.
     ''' </summary>

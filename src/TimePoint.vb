@@ -58,7 +58,7 @@ Friend Structure TimePoint
     ''' Without AlwaysShowHours the minutes do not wrap, so 3725000 ms gives "62:05". With hours it
     ''' gives "1:02:05". ShowFraction appends the milliseconds, as in "62:05.000".
     ''' </summary>
-    Public Function ToString(format As TimeFormatFlags) As String
+    Public Overloads Function ToString(format As TimeFormatFlags) As String
         Dim formatType As String
 
         If ((format And TimeFormatFlags.PadTo2Digits) = TimeFormatFlags.PadTo2Digits) Then
