@@ -197,7 +197,7 @@ Friend Class PlayerPanel
                 Case ElementType.TrackInfoPanel
                     Call New DrawingSurface(CurrentTheme.Colors.Player.DisplayPanel).FillRectangle(g, bounds)
                 Case ElementType.VolumeButton
-                    DrawBox(g, bounds, CurrentTheme.Colors.Player.VolumeButton)
+                    DrawBar(g, bounds, CurrentTheme.Colors.Player.VolumeButton, 0)
             End Select
         End If
 
@@ -324,7 +324,7 @@ Friend Class PlayerPanel
 
                 If Me.ProgressBarEnabled Then
                     Dim size As Integer = bounds.Height
-                    DrawBox(g, New Rectangle(bounds.Left + CInt((bounds.Width - size) * played), bounds.Top, size, size), CurrentTheme.Colors.Player.ProgressButton)
+                    DrawBar(g, New Rectangle(bounds.Left + CInt((bounds.Width - size) * played), bounds.Top, size, size), CurrentTheme.Colors.Player.ProgressButton, 0)
                 End If
         End Select
     End Sub
@@ -371,15 +371,9 @@ Friend Class PlayerPanel
         End If
     End Sub
 
-    Private Shared Sub DrawBox(g As Graphics, bounds As Rectangle, colours As ColorElement)
-        Call New DrawingSurface(colours).FillRectangle(g, bounds)
-        Using border As New Pen(colours.BorderColour)
-            g.DrawRectangle(border, bounds.Left, bounds.Top, bounds.Width - 1, bounds.Height - 1)
-        End Using
-    End Sub
-
     ''' <summary>
-    ''' A bar in its colours, with the part up to fraction filled in the fore colour.
+    ''' A bar in its colours, with the part up to fraction filled in the fore colour; with
+    ''' fraction 0 it is a plain box.
     ''' </summary>
     Private Shared Sub DrawBar(g As Graphics, bounds As Rectangle, colours As ColorElement, fraction As Double)
         Call New DrawingSurface(colours).FillRectangle(g, bounds)
