@@ -25,7 +25,7 @@ Public Class Form1
         ImageGallery.InfoSymbol8x9 = DirectCast(resMgr.GetObject("InfoSymbol8x9"), Bitmap)
         ImageGallery.LastFmLove = DirectCast(resMgr.GetObject("LastFmLove"), Bitmap)
         ImageGallery.LastFmNotLove = DirectCast(resMgr.GetObject("LastFmNotLove"), Bitmap)
-        ImageGallery.LastFmLoveBright = DirectCast(resMgr.GetObject("LastFmNotLoveBright"), Bitmap)
+        ImageGallery.LastFmLoveBright = DirectCast(resMgr.GetObject("LastFmLoveBright"), Bitmap)
 
         ' Fixed preview media state: a stopped track at position 0 with a duration of 190000 ms (3
         ' min 10 s).
@@ -519,10 +519,10 @@ Public Class Form1
         Return Color.Empty
     End Function
     ''' <summary>
-    ''' The text is split into lines on LF, and each line is read as name=value. Quotes and CR are
-    ''' removed from the value, so accent="200,40,40" defines accent. Lines without exactly one '='
-    ''' are skipped. The first definition of a name wins, and a value may name a variable defined
-    ''' earlier.
+    ''' The text is split into lines on LF, and each line is read as name=value. Quotes, CR and the
+    ''' spaces around the value are removed from it, so accent = "200,40,40" defines accent. Lines
+    ''' without exactly one '=' are skipped. The first definition of a name wins, and a value may
+    ''' name a variable defined earlier.
     ''' </summary>
     Private Shared Sub ReadVariables(ByVal reader As System.Xml.XmlTextReader)
         Dim vars() As String = reader.ReadString.Split(ControlChars.Lf)
@@ -531,7 +531,7 @@ Public Class Form1
             If definition.Length = 2 Then
                 Dim varName As String = definition(0).Trim
                 If Not variables.ContainsKey(varName) Then
-                    variables.Add(varName, ParseColour(definition(1).Replace("""", "").Replace(vbLf, "").Replace(vbCr, "")))
+                    variables.Add(varName, ParseColour(definition(1).Replace("""", "").Replace(vbLf, "").Replace(vbCr, "").Trim()))
                 End If
             End If
         Next f

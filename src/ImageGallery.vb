@@ -205,7 +205,7 @@ Friend Class ImageGallery
 				EqualiserG.DrawLine(barPen, 0, 6, 6, 6)
 
 				EqualiserG.DrawLine(barPen, 7, 10, 11, 10)
-				EqualiserG.DrawLine(barPen, 7, 10, 11, 10)
+				EqualiserG.DrawLine(barPen, 7, 11, 11, 11)
 
 				EqualiserG.DrawLine(barPen, 12, 6, 18, 6)
 				EqualiserG.DrawLine(barPen, 12, 7, 18, 7)

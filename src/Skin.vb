@@ -9,8 +9,8 @@ Friend Class Skin
     Public Shared ControlElements() As Element
 
     ''' <summary>
-    ''' Variable names match case-insensitively. Nothing in this class clears the dictionary, so
-    ''' variables from an earlier load remain.
+    ''' Variable names match case-insensitively. LoadXmlSkin clears the dictionary, so each load
+    ''' starts from the variables of its own source skin.
     ''' </summary>
     Private Shared variables As Dictionary(Of String, Color) = New Dictionary(Of String, Color)(StringComparer.OrdinalIgnoreCase)
 
@@ -229,9 +229,9 @@ Friend Class Skin
                 Dim variableName As String = items(0).Trim()
 
                 If variables.ContainsKey(variableName) = False Then
-                    ' Quotes and the CR left over from CRLF line endings are removed before the
-                    ' value is parsed.
-                    variables.Add(variableName, ParseColour(items(1).Replace("""", "").Replace(vbLf, "").Replace(vbCr, "")))
+                    ' Quotes, the CR left over from CRLF line endings and the spaces around the
+                    ' value are removed before the value is parsed.
+                    variables.Add(variableName, ParseColour(items(1).Replace("""", "").Replace(vbLf, "").Replace(vbCr, "").Trim()))
                 End If
             End If
         Next
@@ -340,6 +340,7 @@ Friend Class Skin
     ''' </summary>
     Private Shared Sub LoadXmlSkin(skinUrl As String)
         SourceSkinUrl = skinUrl
+        variables.Clear()
 
         Dim isSet = False
 

@@ -103,11 +103,12 @@ Public Class ToolbarTests
     Public Sub ReloadShowsAnEditedSkin()
         Dim skinXml As String = IO.File.ReadAllText(IO.Path.Combine(Folder, "skin.xml"))
         WriteFile("skin.xml", skinXml.Replace("relativeTo=""PanelMinusProgressBar.Left"" offset=""6""", "relativeTo=""PanelMinusProgressBar.Left"" offset=""20"""))
-        WriteFile("sourceskin.xml", IO.File.ReadAllText(IO.Path.Combine(Folder, "sourceskin.xml")).Replace("<element id=""Player.Volume"" fg=""accent""", "<element id=""Player.Volume"" fg=""1,2,3"""))
+        WriteFile("sourceskin.xml", IO.File.ReadAllText(IO.Path.Combine(Folder, "sourceskin.xml")).Replace("<element id=""Player.Volume"" fg=""accent""", "<element id=""Player.Volume"" fg=""1,2,3""").Replace("accent=""200,90,40""", "accent=""4,5,6"""))
 
         form.reloadButton.PerformClick()
 
         Assert.Equal(20, Find(ElementType.PrevTrackButton).Left)
         Assert.Equal(Color.FromArgb(1, 2, 3), CurrentTheme.Colors.Player.Volume.ForeColour)
+        Assert.Equal(Color.FromArgb(4, 5, 6), CurrentTheme.Colors.Player.Control.Default.BackColour)
     End Sub
 End Class
