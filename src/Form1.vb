@@ -96,15 +96,15 @@ Public Class Form1
     ''' These handlers use Click, which fires after a user toggle has already updated Checked.
     ''' Setting Checked in code does not raise Click.
     ''' </summary>
-    Private Sub prevEnabled_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles prevEnabled.Click
+    Private Sub prevEnabled_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles prevEnabled.Click
         Me.playerPanel.SetState(ElementType.PrevTrackButton, If(Me.prevEnabled.Checked, ElementState.Default, ElementState.Disabled))
     End Sub
 
-    Private Sub nextEnabled_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nextEnabled.Click
+    Private Sub nextEnabled_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nextEnabled.Click
         Me.playerPanel.SetState(ElementType.NextTrackButton, If(Me.nextEnabled.Checked, ElementState.Default, ElementState.Disabled))
     End Sub
 
-    Private Sub spectrumOn_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles spectrumOn.Click
+    Private Sub spectrumOn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles spectrumOn.Click
         ' The flag is flipped rather than copied from Checked, so it stays in step only while its
         ' starting value matches the checkbox's initial Checked state. The same applies to the
         ' love and rating handlers.
@@ -112,22 +112,22 @@ Public Class Form1
         Me.playerPanel.RefreshConfiguration()
     End Sub
 
-    Private Sub loveOn_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles loveOn.Click
+    Private Sub loveOn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles loveOn.Click
         UserConfiguration.NowPlayingOptions.PlayerShowLoveRating = Not UserConfiguration.NowPlayingOptions.PlayerShowLoveRating
         Me.playerPanel.RefreshConfiguration()
     End Sub
 
-    Private Sub ratingOn_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ratingOn.Click
+    Private Sub ratingOn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ratingOn.Click
         UserConfiguration.NowPlayingOptions.PlayerShowRating = Not UserConfiguration.NowPlayingOptions.PlayerShowRating
         Me.playerPanel.RefreshConfiguration()
     End Sub
 
-    Private Sub progressButtonOn_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles progressButtonOn.Click
+    Private Sub progressButtonOn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles progressButtonOn.Click
         Me.playerPanel.ProgressBarEnabled = Me.progressButtonOn.Checked
         Me.playerPanel.Invalidate()
     End Sub
 
-    Private Sub bufferOn_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bufferOn.Click
+    Private Sub bufferOn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bufferOn.Click
         If Me.bufferOn.Checked Then
             ' Passing Nothing simulates a buffering start with no media argument, for the preview
             ' only.
