@@ -374,13 +374,13 @@ Public Class Form1
                                                     writer.Write(CByte(1))
                                                     Select Case subtree.Name
                                                         Case "left"
-                                                            writer.Write(CByte(0))
+                                                            writer.Write(CByte(ElementAnchor.Left))
                                                         Case "top"
-                                                            writer.Write(CByte(1))
+                                                            writer.Write(CByte(ElementAnchor.Top))
                                                         Case "right"
-                                                            writer.Write(CByte(2))
+                                                            writer.Write(CByte(ElementAnchor.Right))
                                                         Case "bottom"
-                                                            writer.Write(CByte(3))
+                                                            writer.Write(CByte(ElementAnchor.Bottom))
                                                     End Select
                                                     Dim location As ElementLocationRule = Skin.ParseLocation(subtree.GetAttribute("relativeTo"), subtree.GetAttribute("offset"))
                                                     writer.Write(CByte(location.RelativeTo))
@@ -482,7 +482,7 @@ Public Class Form1
                                     writer.Write(CByte(rule.RelativeTo))
                                     writer.Write(CByte(rule.Anchor))
                                     writer.Write(rule.Offset)
-                                    writer.Write(CByte(0))
+                                    writer.Write(CByte(ElementPartType.None))
                                 End If
                             End While
                             reader.Close()
