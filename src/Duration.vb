@@ -32,10 +32,10 @@ Structure Duration
 		End Get
 	End Property
 	Public Overloads Overrides Function ToString() As String
-		Return ToString(CType(Me.MilliSeconds, Long), TimeFormatFlags.None)
+		Return ToString(Me.MilliSeconds, TimeFormatFlags.None)
 	End Function
 	Public Overloads Function ToString(ByVal format As TimeFormatFlags) As String
-		Return ToString(CType(Me.MilliSeconds, Long), format)
+		Return ToString(Me.MilliSeconds, format)
 	End Function
 	''' <summary>
 	''' The flags are checked in order: AlwaysShowHours, then Rounded, then HoursFormat, otherwise

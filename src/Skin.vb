@@ -220,7 +220,7 @@ Friend Class Skin
     ''' ParseColour looks it up.
     ''' </summary>
     Private Shared Sub ReadVariables(reader As XmlTextReader)
-        Dim values() As String = reader.ReadString().Split(CChar(vbLf))
+        Dim values() As String = reader.ReadString().Split(ControlChars.Lf)
 
         For Each line As String In values
             Dim items() As String = line.Split("="c)

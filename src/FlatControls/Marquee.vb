@@ -111,7 +111,7 @@ Namespace FlatControls
                                     Using text As New SolidBrush(textColour)
                                         Using sf As New StringFormat
                                             sf.Trimming = StringTrimming.EllipsisCharacter
-                                            sf.FormatFlags = CType(StringFormatFlags.MeasureTrailingSpaces Or StringFormatFlags.NoWrap, StringFormatFlags)
+                                            sf.FormatFlags = StringFormatFlags.MeasureTrailingSpaces Or StringFormatFlags.NoWrap
                                             ' The margin moves the text down and shrinks the
                                             ' drawing height by the same amount.
                                             gt.DrawString(textValue, effectiveFont, text, New Rectangle(0, VerticalTextMargin, textImage.Width, textImage.Height - VerticalTextMargin), sf)
@@ -236,7 +236,7 @@ Namespace FlatControls
                     textValue = textValue & "   ::: "
                 End If
                 Using sf As New StringFormat
-                    sf.FormatFlags = CType(StringFormatFlags.MeasureTrailingSpaces Or StringFormatFlags.NoWrap, StringFormatFlags)
+                    sf.FormatFlags = StringFormatFlags.MeasureTrailingSpaces Or StringFormatFlags.NoWrap
                     textValueWidth = CInt(g.MeasureString(textValue, effectiveFont, 0, sf).Width + 0.5F)
                 End Using
             End If
@@ -245,7 +245,7 @@ Namespace FlatControls
                 Using text2 As New SolidBrush(textColour)
                     Using sf As New StringFormat
                         sf.Trimming = StringTrimming.EllipsisCharacter
-                        sf.FormatFlags = CType(StringFormatFlags.MeasureTrailingSpaces Or StringFormatFlags.NoWrap, StringFormatFlags)
+                        sf.FormatFlags = StringFormatFlags.MeasureTrailingSpaces Or StringFormatFlags.NoWrap
                         gt.DrawString(textValue, effectiveFont, text2, New Rectangle(0, VerticalTextMargin, textImage.Width, textImage.Height - VerticalTextMargin), sf)
                     End Using
                 End Using
