@@ -96,20 +96,20 @@ Friend Class DrawingSurface
 			Using foreBrush = New SolidBrush(colours.ForeColour)
 				g.FillRectangle(foreBrush, New Rectangle(2, 5, 3, 6))
 			End Using
-			Using borderPen = New Pen(colours.ForeColour)
-				g.DrawLine(borderPen, 5, 4, 5, 11)
-				g.DrawLine(borderPen, 6, 3, 6, 12)
-				g.DrawLine(borderPen, 7, 2, 7, 13)
-				g.DrawLine(borderPen, 8, 1, 8, 14)
+			Using forePen = New Pen(colours.ForeColour)
+				g.DrawLine(forePen, 5, 4, 5, 11)
+				g.DrawLine(forePen, 6, 3, 6, 12)
+				g.DrawLine(forePen, 7, 2, 7, 13)
+				g.DrawLine(forePen, 8, 1, 8, 14)
 			End Using
 		Else
 			g.PixelOffsetMode = PixelOffsetMode.HighQuality
 			g.SmoothingMode = SmoothingMode.HighQuality
-			Using borderPen = New Pen(colours.ForeColour)
+			Using forePen = New Pen(colours.ForeColour)
 				' -90 with a 180 sweep draws the right half of each ellipse, giving two waves
 				' right of the cone.
-				g.DrawArc(borderPen, New Rectangle(9, 5, 3, 5), -90, 180)
-				g.DrawArc(borderPen, New Rectangle(9, 4, 5, 7), -90, 180)
+				g.DrawArc(forePen, New Rectangle(9, 5, 3, 5), -90, 180)
+				g.DrawArc(forePen, New Rectangle(9, 4, 5, 7), -90, 180)
 			End Using
 		End If
 	End Sub
@@ -140,13 +140,13 @@ Friend Class DrawingSurface
         ' right. For bounds 0,0,20,20 with stride 6, that gives x 8, y 4, 9 wide, 12 high.
         Dim arrowBounds As New Rectangle(leftAdjustment + bounds.Left + (bounds.Width - arrowStride) \ 2 + 1, bounds.Top + (bounds.Height - arrowStride * 2) \ 2, arrowStride * 3 \ 2, arrowStride * 2)
 
-        Using c2 = New SolidBrush(colour)
+        Using arrowBrush = New SolidBrush(colour)
             ' True puts the tip at the right edge's midpoint. False puts it at the left.
             If rightToLeft Then
-                g.FillPolygon(c2, New Point() {arrowBounds.Location, New Point(arrowBounds.Left, arrowBounds.Bottom), _
+                g.FillPolygon(arrowBrush, New Point() {arrowBounds.Location, New Point(arrowBounds.Left, arrowBounds.Bottom), _
                               New Point(arrowBounds.Right, arrowBounds.Top + (arrowBounds.Bottom - arrowBounds.Top) \ 2)})
             Else
-                g.FillPolygon(c2, New Point() {New Point(arrowBounds.Left, arrowBounds.Top + (arrowBounds.Bottom - arrowBounds.Top) \ 2), New Point(arrowBounds.Right, arrowBounds.Top), _
+                g.FillPolygon(arrowBrush, New Point() {New Point(arrowBounds.Left, arrowBounds.Top + (arrowBounds.Bottom - arrowBounds.Top) \ 2), New Point(arrowBounds.Right, arrowBounds.Top), _
                               New Point(arrowBounds.Right, arrowBounds.Bottom)})
             End If
         End Using
@@ -159,14 +159,14 @@ Friend Class DrawingSurface
 			' A gradient is drawn only when a style is set and the colours differ. Every style
 			' other than None draws the same vertical gradient.
 			If Me.BackColorBlendStyle = ColorBlendStyle.None OrElse Me.BackColor.Equals(Me.BackColor2) Then
-				Using c = New SolidBrush(Me.BackColor)
-					g.FillRectangle(c, bounds)
+				Using backBrush = New SolidBrush(Me.BackColor)
+					g.FillRectangle(backBrush, bounds)
 				End Using
 			Else
 				' Left set to None on g after return.
 				g.SmoothingMode = SmoothingMode.None
-				Using c3 = New LinearGradientBrush(bounds, Me.BackColor, Me.BackColor2, LinearGradientMode.Vertical)
-					g.FillRectangle(c3, bounds)
+				Using gradientBrush = New LinearGradientBrush(bounds, Me.BackColor, Me.BackColor2, LinearGradientMode.Vertical)
+					g.FillRectangle(gradientBrush, bounds)
 				End Using
 			End If
 		End If

@@ -64,8 +64,8 @@ Friend Class ImageGallery
 		Using g2 As Graphics = Graphics.FromImage(img)
 			g2.CompositingMode = Drawing2D.CompositingMode.SourceOver
 			g2.CompositingQuality = Drawing2D.CompositingQuality.AssumeLinear
-			Using bl As New Drawing2D.LinearGradientBrush(New Rectangle(0, 0, 17, 11), colours.GetMidBackColour(0.7), colours.GetMidBackColour(0.3), Drawing2D.LinearGradientMode.Vertical)
-				g2.FillRectangle(bl, New Rectangle(0, 0, 17, 11))
+			Using gradientBrush As New Drawing2D.LinearGradientBrush(New Rectangle(0, 0, 17, 11), colours.GetMidBackColour(0.7), colours.GetMidBackColour(0.3), Drawing2D.LinearGradientMode.Vertical)
+				g2.FillRectangle(gradientBrush, New Rectangle(0, 0, 17, 11))
 			End Using
 			g2.DrawImage(srcImage, New Rectangle(0, 0, 17, 11))
 		End Using
@@ -190,10 +190,10 @@ Friend Class ImageGallery
 			EqualiserG.SmoothingMode = Drawing2D.SmoothingMode.None
 			EqualiserG.PixelOffsetMode = Drawing2D.PixelOffsetMode.None
 			EqualiserG.Clear(colours.BackColour)
-			Using foreBrush As New Pen(Color.FromArgb(170, colours.ForeColour), 3)
-				EqualiserG.DrawLine(foreBrush, 3, 2, 3, 13)
-				EqualiserG.DrawLine(foreBrush, 9, 2, 9, 13)
-				EqualiserG.DrawLine(foreBrush, 15, 2, 15, 13)
+			Using trackPen As New Pen(Color.FromArgb(170, colours.ForeColour), 3)
+				EqualiserG.DrawLine(trackPen, 3, 2, 3, 13)
+				EqualiserG.DrawLine(trackPen, 9, 2, 9, 13)
+				EqualiserG.DrawLine(trackPen, 15, 2, 15, 13)
 			End Using
 			Using forePen As New Pen(colours.ForeColour, 1)
 				EqualiserG.DrawLine(forePen, 3, 2, 3, 12)

@@ -100,29 +100,29 @@ Friend Class Skin
     ''' left at 0.
     ''' </summary>
     Public Shared Function ParseLocation(relativeToValue As String, offsetValue As String) As ElementLocationRule
-        Dim l As ElementLocationRule
+        Dim location As ElementLocationRule
         Dim offset As Integer
         Dim locationParts() As String = relativeToValue.Split("."c)
-        l.RelativeTo = GetElementType(locationParts(0))
+        location.RelativeTo = GetElementType(locationParts(0))
 
         Select Case locationParts(1)
             Case "Left"
-                l.Anchor = ElementAnchor.Left
+                location.Anchor = ElementAnchor.Left
 
             Case "Top"
-                l.Anchor = ElementAnchor.Top
+                location.Anchor = ElementAnchor.Top
 
             Case "Right"
-                l.Anchor = ElementAnchor.Right
+                location.Anchor = ElementAnchor.Right
 
             Case "Bottom"
-                l.Anchor = ElementAnchor.Bottom
+                location.Anchor = ElementAnchor.Bottom
 
             Case "HorizontalCenter"
-                l.Anchor = ElementAnchor.HorizontalCenter
+                location.Anchor = ElementAnchor.HorizontalCenter
 
             Case "VerticalCenter"
-                l.Anchor = ElementAnchor.VerticalCenter
+                location.Anchor = ElementAnchor.VerticalCenter
 
             Case Else
                 Throw New InvalidDataException("relativeTo is not valid")
@@ -132,9 +132,9 @@ Friend Class Skin
             Throw New InvalidDataException("offset is not a number")
         End If
 
-        l.Offset = offset
+        location.Offset = offset
 
-        Return l
+        Return location
     End Function
 
     Private Shared Function ParseColourElement(reader As XmlTextReader) As ColorElement
@@ -342,7 +342,7 @@ Friend Class Skin
         SourceSkinUrl = skinUrl
         variables.Clear()
 
-        Dim isSet = False
+        Dim isProgressButtonSet = False
 
         Using fs = New FileStream(skinUrl, FileMode.Open, FileAccess.Read, FileShare.Read, 4096, FileOptions.SequentialScan)
             Using reader As New XmlTextReader(fs)
@@ -407,7 +407,7 @@ Friend Class Skin
                             Case "Player.ProgressButton"
                                 ' Marks the progress button as set explicitly, so the fallback
                                 ' after the loop leaves it alone.
-                                isSet = True
+                                isProgressButtonSet = True
                                 CurrentTheme.Colors.Player.ProgressButton = ParseColourElement(reader)
                         End Select
                     ElseIf reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "variables" Then
@@ -419,7 +419,7 @@ Friend Class Skin
 
         ' With no Player.ProgressButton entry, the progress button copies the default control
         ' colours.
-        If isSet = False Then
+        If isProgressButtonSet = False Then
             CurrentTheme.Colors.Player.ProgressButton = CurrentTheme.Colors.Player.Control.Default
         End If
     End Sub

@@ -108,13 +108,13 @@ Namespace FlatControls
                             Using g As Graphics = parent.CreateGraphics()
                                 Using gt As Graphics = Graphics.FromImage(textImage)
                                     gt.DrawImageUnscaled(backgroundImage, 0, 0)
-                                    Using text As New SolidBrush(textColour)
+                                    Using textBrush As New SolidBrush(textColour)
                                         Using sf As New StringFormat
                                             sf.Trimming = StringTrimming.EllipsisCharacter
                                             sf.FormatFlags = StringFormatFlags.MeasureTrailingSpaces Or StringFormatFlags.NoWrap
                                             ' The margin moves the text down and shrinks the
                                             ' drawing height by the same amount.
-                                            gt.DrawString(textValue, effectiveFont, text, New Rectangle(0, VerticalTextMargin, textImage.Width, textImage.Height - VerticalTextMargin), sf)
+                                            gt.DrawString(textValue, effectiveFont, textBrush, New Rectangle(0, VerticalTextMargin, textImage.Width, textImage.Height - VerticalTextMargin), sf)
                                         End Using
                                     End Using
                                 End Using
@@ -242,11 +242,11 @@ Namespace FlatControls
             End If
             Using gt As Graphics = Graphics.FromImage(textImage)
                 gt.DrawImageUnscaled(backgroundImage, 0, 0)
-                Using text2 As New SolidBrush(textColour)
+                Using textBrush As New SolidBrush(textColour)
                     Using sf As New StringFormat
                         sf.Trimming = StringTrimming.EllipsisCharacter
                         sf.FormatFlags = StringFormatFlags.MeasureTrailingSpaces Or StringFormatFlags.NoWrap
-                        gt.DrawString(textValue, effectiveFont, text2, New Rectangle(0, VerticalTextMargin, textImage.Width, textImage.Height - VerticalTextMargin), sf)
+                        gt.DrawString(textValue, effectiveFont, textBrush, New Rectangle(0, VerticalTextMargin, textImage.Width, textImage.Height - VerticalTextMargin), sf)
                     End Using
                 End Using
             End Using
@@ -268,14 +268,14 @@ Namespace FlatControls
                     Using gt As Graphics = Graphics.FromImage(textImage)
                         gt.DrawImageUnscaled(backgroundImage, 0, 0)
                         Dim pos As Integer = 0 - tickCount
-                        Using text As New SolidBrush(textColour)
-                            gt.DrawString(textValue, effectiveFont, text, New Point(pos, VerticalTextMargin))
+                        Using textBrush As New SolidBrush(textColour)
+                            gt.DrawString(textValue, effectiveFont, textBrush, New Point(pos, VerticalTextMargin))
                             ' A second copy is drawn right behind the first to fill the space left
                             ' after the first copy ends. Example: image 200 wide, text 300, offset
                             ' 150. The first copy starts at -150 and the second at 150, which is
                             ' less than 200, so it is drawn.
                             If pos + textValueWidth < textImage.Width Then
-                                gt.DrawString(textValue, effectiveFont, text, New Point(pos + textValueWidth, VerticalTextMargin))
+                                gt.DrawString(textValue, effectiveFont, textBrush, New Point(pos + textValueWidth, VerticalTextMargin))
                             End If
                         End Using
                     End Using
